@@ -810,7 +810,7 @@ weiter:
                 & FünfBisFünfundzwanzigTausend & " - >5.000, >10.000, >17.500, <25.000" & vbCrLf _
                 & ÜberfünfundzwanzigTausend & " - >25.000, >50.000, >75.000, >100.000" & vbCrLf _
                 & Alles & " - <5.000 <25.000, <50.000, >50.000"
-            mld.ShowDialog()
+            MessageForm.ShowDialog()
         Else
             PlaySound("Fehlerton.wav")
         End If
@@ -1080,7 +1080,7 @@ weiter:
             Case Keys.F1
                 e.SuppressKeyPress = True
                 Prompt = My.Computer.FileSystem.ReadAllText(AppPath & "easycity.txt")
-                mld.ShowDialog()
+                MessageForm.ShowDialog()
             Case Keys.F3
                 If S0 <> -1 Then
                     SuchWort = Ort(S0).ToString
