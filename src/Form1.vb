@@ -74,7 +74,7 @@ Public Class Form1
 
         If Ret Then
             ' The buffer is space-padded; the path ends at the first null character.
-            sFile = Strings.Left(sRet, InStr(sRet, Chr$(0)) - 1)
+            sFile = Strings.Left(sRet, InStr(sRet, Chr(0)) - 1)
             ' Daten laden
             sCmd = "open " & sFile & " type MPEGVideo alias " & sAlias
             sRet = CStr(0)
@@ -158,7 +158,7 @@ Public Class Form1
         End With
         If machnet Then
             MsgBox(was, MsgBoxStyle.Critical)
-            Application.Exit()
+            End
         End If
     End Sub
 End Class
