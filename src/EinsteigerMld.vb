@@ -50,6 +50,6 @@ Public Class EinsteigerMld
         End Select
     End Sub
     Private Sub Txt_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Txt.LostFocus
-        Me.Close()
+        If Me.Visible Then Me.Close()
     End Sub
 End Class
