@@ -7,7 +7,6 @@ Public Class EinsteigerMld
     End Sub
 
     Private Sub EinsteigerMld_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
-        Me.Close()
 
     End Sub
 
