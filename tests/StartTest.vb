@@ -1,0 +1,29 @@
+Public Class StartTest
+    <Fact>
+    Sub StartZeigtWillkommenUndDannDieKarte()
+        Programm.Prüfe(Me, Sub()
+                               Dim p As Programm = Programm.Starte()
+                               Dim Willkommen As MessageForm = p.Warte(Of MessageForm)()
+                               Assert.Contains("Willkommen bei", p.Lies(Function() Willkommen.Rtf.Text))
+                               p.Drücke(Willkommen.Rtf, Keys.Enter)
+                               Dim Karte As DLKarte = p.Warte(Of DLKarte)()
+                               Assert.StartsWith("Normalansicht - Karte 1 - Zeile 1 Spalte 1", p.Lies(Function() Karte.TxtStatus.Text))
+                               p.Drücke(Karte.MainText, Keys.Escape)
+                               Assert.True(p.Beendet())
+                           End Sub)
+    End Sub
+
+    <Fact>
+    Sub OhneDkDatVerweigertDenStart()
+        Dim Ausgabe As String = Programm.Prüfe(Me, Sub()
+                                                       Dim p As Programm = Programm.Starte()
+                                                       Dim Meldung As Form = p.Warte(Of Form)("easycity")
+                                                       Console.WriteLine(p.Beantworte(Meldung, DialogResult.OK))
+                                                       ' After OK the program ends itself, and with it this process.
+                                                       Threading.Thread.Sleep(20000)
+                                                       Console.WriteLine("noch da")
+                                                   End Sub, Ohne:="dk.dat")
+        Assert.Contains("Eine Programmdatei fehlt", Ausgabe)
+        Assert.DoesNotContain("noch da", Ausgabe)
+    End Sub
+End Class
