@@ -126,6 +126,16 @@ Public Class Programm
     End Function
 
     ''' <summary>
+    ''' Does on the program's thread and waits for it.
+    ''' </summary>
+    Public Sub Tue(ByVal Handlung As Action)
+        Lies(Function()
+                 Handlung()
+                 Return True
+             End Function)
+    End Sub
+
+    ''' <summary>
     ''' A key pressed on a control, as its KeyDown handler gets it; returns without waiting, since
     ''' the key may open a modal window.
     ''' </summary>
