@@ -1,23 +1,16 @@
 Public Class NamenTest
-    Const Einstellungen As String = "\Köln, Domstadt mit Ford\6,957068\50,93811\False\3\91\15\0\0"
-
     ''' <summary>
-    ''' Starts with the settings given and returns the map, once shown.
+    ''' easycity.ini with the name display and the colours off.
     ''' </summary>
-    Shared Function ZeigeKarte(ByVal p As Programm) As DLKarte
-        Dim Willkommen As MessageForm = p.Warte(Of MessageForm)()
-        p.Drücke(Willkommen.Rtf, Keys.Enter)
-        Return p.Warte(Of DLKarte)()
-    End Function
+    Public Const OhneNamen As String = "False\Köln, Domstadt mit Ford\6,957068\50,93811\False\3\91\15\0\0"
 
     <Fact>
     Sub OhneNamensanzeigeSpieltDerOrtSeinenNamen()
         Programm.Prüfe(Me, Sub()
                                Dim Protokoll As String = Path.GetTempFileName()
                                Environment.SetEnvironmentVariable("MCI_PROTOKOLL", Protokoll)
-                               File.WriteAllText(Path.Combine(Programm.Ordner, "easycity.ini"), "False" & Einstellungen)
-                               Dim p As Programm = Programm.Starte()
-                               Dim Karte As DLKarte = ZeigeKarte(p)
+                               Dim p As Programm = Programm.Starte(OhneNamen)
+                               Dim Karte As DLKarte = p.Karte()
                                ' Kiel, index 1, in line 15, column 59; then Flensburg, index 0, line 5, column 50.
                                p.Tue(Sub() Karte.MainText.SelectionStart = 15 * 65 + 58)
                                p.Tue(Sub() Karte.MainText.SelectionStart = 5 * 65 + 49)

@@ -19,17 +19,20 @@ Public Class Programm
         End Get
     End Property
 
-    Shared Function Main(ByVal args As String()) As Integer
+    ''' <summary>
+    ''' The test's own process: runs the test, then ends, whatever windows the program still shows.
+    ''' </summary>
+    Shared Sub Main(ByVal args As String())
         ImEigenenProzess = True
         Dim Art As Type = GetType(Programm).Assembly.GetType(args(0))
         Try
             Art.GetMethod(args(1)).Invoke(Activator.CreateInstance(Art), Nothing)
         Catch ex As Reflection.TargetInvocationException
             Console.Error.WriteLine(ex.InnerException)
-            Return 1
+            Environment.Exit(1)
         End Try
-        Return 0
-    End Function
+        Environment.Exit(0)
+    End Sub
 
     ''' <summary>
     ''' Runs the calling test in a process of its own and gives back what it wrote. Ohne leaves a
@@ -82,9 +85,11 @@ Public Class Programm
     End Function
 
     ''' <summary>
-    ''' Starts the program as easycity.exe does, on a thread of its own.
+    ''' Starts the program as easycity.exe does, on a thread of its own; with the settings given,
+    ''' easycity.ini holds them first.
     ''' </summary>
-    Public Shared Function Starte() As Programm
+    Public Shared Function Starte(Optional ByVal Einstellungen As String = Nothing) As Programm
+        If Einstellungen IsNot Nothing Then File.WriteAllText(Path.Combine(Ordner, "easycity.ini"), Einstellungen)
         Dim p As New Programm
         p.Lauf = New Thread(Sub()
                                 Try
@@ -98,6 +103,14 @@ Public Class Programm
         p.Lauf.IsBackground = True
         p.Lauf.Start()
         Return p
+    End Function
+
+    ''' <summary>
+    ''' Closes the welcome message with Enter and returns the map, once shown.
+    ''' </summary>
+    Public Function Karte() As DLKarte
+        Drücke(Warte(Of MessageForm)().Rtf, Keys.Enter)
+        Return Warte(Of DLKarte)()
     End Function
 
     ''' <summary>
@@ -136,15 +149,57 @@ Public Class Programm
     End Sub
 
     ''' <summary>
-    ''' A key pressed on a control, as its KeyDown handler gets it; returns without waiting, since
-    ''' the key may open a modal window.
+    ''' A key pressed on a control, as its KeyDown handler gets it. Without Warten it returns at
+    ''' once, since the key may open a modal window.
     ''' </summary>
-    Public Sub Drücke(ByVal Ziel As Control, ByVal Taste As Keys)
-        Ziel.BeginInvoke(New Action(Sub()
-                                        Dim Aufruf As Reflection.MethodInfo = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-                                        Aufruf.Invoke(Ziel, New Object() {New KeyEventArgs(Taste)})
-                                    End Sub))
+    Public Function Drücke(ByVal Ziel As Control, ByVal Taste As Keys, Optional ByVal Warten As Boolean = False) As KeyEventArgs
+        Dim Args As New KeyEventArgs(Taste)
+        Dim Handlung As Action = Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Ziel, New Object() {Args})
+        If Warten Then Tue(Handlung) Else Ziel.BeginInvoke(Handlung)
+        Return Args
+    End Function
+
+    ''' <summary>
+    ''' A character typed into a control, as its KeyPress handler gets it.
+    ''' </summary>
+    Public Sub Tippe(ByVal Ziel As Control, ByVal Zeichen As Char)
+        Ziel.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Ziel, New Object() {New KeyPressEventArgs(Zeichen)})))
     End Sub
+
+    ''' <summary>
+    ''' Chooses a context menu item as a click does: the menu raises ItemClicked.
+    ''' </summary>
+    Public Sub Wähle(ByVal Menü As ToolStrip, ByVal Eintrag As String)
+        Menü.BeginInvoke(New Action(Sub() GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Menü, New Object() {New ToolStripItemClickedEventArgs(Menü.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = Eintrag))})))
+    End Sub
+
+    ''' <summary>
+    ''' Answers an input box (InputBox) with the text, or cancels it where the text is Nothing.
+    ''' </summary>
+    Public Sub Antworte(ByVal Abfrage As Form, ByVal Text As String)
+        Abfrage.BeginInvoke(New Action(Sub()
+                                           If Text IsNot Nothing Then Abfrage.Controls.OfType(Of TextBox).First.Text = Text
+                                           Abfrage.Controls.OfType(Of Button).First(Function(b) b.Text = If(Text Is Nothing, "Cancel", "OK")).PerformClick()
+                                       End Sub))
+    End Sub
+
+    ''' <summary>
+    ''' Whether a form closed within the time.
+    ''' </summary>
+    Public Function Zu(ByVal Fenster As Form, Optional ByVal Sekunden As Integer = 10) As Boolean
+        Dim Ende As Date = Now.AddSeconds(Sekunden)
+        Do While Lies(Function() Fenster.Visible) And Now < Ende
+            Thread.Sleep(100)
+        Loop
+        Return Not Lies(Function() Fenster.Visible)
+    End Function
+
+    ''' <summary>
+    ''' The fields of easycity.ini.
+    ''' </summary>
+    Public Shared Function Ini() As String()
+        Return File.ReadAllText(Path.Combine(Ordner, "easycity.ini")).Split("\"c)
+    End Function
 
     ''' <summary>
     ''' The text of a message box (MsgBox), answered with that result.
