@@ -151,7 +151,7 @@ Public Class DLKarte
         Antwort = MsgBox("Möchtest Du die Aktivierung löschen?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2)
         ' 6 is the Yes button; DefaultButton2 makes No the default.
         If Antwort = 6 Then
-            My.Computer.Registry.CurrentUser.SetValue("HKEY_CURRENT_USER\Software\MyAppCity", "", "0000")
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\MyAppCity", "", "0000")
             MsgBox("gelöscht!")
             Application.Exit()
         End If
