@@ -78,7 +78,7 @@ Public Class MessageForm
                     Do
                         index = Rtf.Text.Substring(zähler).IndexOf(stichwort)
                         If index <> -1 Then
-                            Me.Rtf.AccessibleName = Me.Rtf.Text.Substring(index)
+                            Me.Rtf.AccessibleName = Me.Rtf.Text.Substring(zähler + index)
                             Me.Rtf.SelectionStart = zähler + index
                             Me.Rtf.ScrollToCaret()
                             PlaySound("kontrollton.wav")
