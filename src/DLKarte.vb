@@ -153,7 +153,7 @@ Public Class DLKarte
         If Antwort = 6 Then
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\MyAppCity", "", "0000")
             MsgBox("gelöscht!")
-            Application.Exit()
+            Me.Close()
         End If
 
     End Sub
