@@ -6,6 +6,9 @@ cd "$(dirname "$0")"
 dotnet build stubs/Datenanleger/Datenanleger.vbproj -nologo -v q > /dev/null
 Ordner=src/bin/Debug/net48
 export MONO_IOMAP=all LANG=de_DE.UTF-8
+# Where the C library lacks the German locale, X input methods fail and Mono crashes on keys
+# such as the Apps key; the map needs no input method.
+export MONO_WINFORMS_XIM_STYLE=disabled
 Anzeige=()
 [ -n "$DISPLAY" ] || Anzeige=(xvfb-run -a)
 if [ ! -d "$Ordner/sounds" ] || [ ! -d "$Ordner/karten" ]; then
