@@ -11,7 +11,6 @@ Imports System.Threading
 Public Class Programm
     Private Shared ImEigenenProzess As Boolean
     Private Const Bestanden As String = "Test bestanden."
-    Private Lauf As Thread
     Private Fehler As Exception
 
     Public Shared ReadOnly Property Ordner As String
@@ -96,17 +95,17 @@ Public Class Programm
     Public Shared Function Starte(Optional ByVal Einstellungen As String = Nothing) As Programm
         If Einstellungen IsNot Nothing Then File.WriteAllText(Path.Combine(Ordner, "easycity.ini"), Einstellungen)
         Dim p As New Programm
-        p.Lauf = New Thread(Sub()
-                                Try
-                                    Dim Anwendung As New Global.easycity.My.MyApplication
-                                    Anwendung.Run(New String() {})
-                                Catch ex As Exception
-                                    p.Fehler = ex
-                                End Try
-                            End Sub)
-        p.Lauf.SetApartmentState(ApartmentState.STA)
-        p.Lauf.IsBackground = True
-        p.Lauf.Start()
+        Dim Lauf As New Thread(Sub()
+                                   Try
+                                       Dim Anwendung As New Global.easycity.My.MyApplication
+                                       Anwendung.Run(New String() {})
+                                   Catch ex As Exception
+                                       p.Fehler = ex
+                                   End Try
+                               End Sub)
+        Lauf.SetApartmentState(ApartmentState.STA)
+        Lauf.IsBackground = True
+        Lauf.Start()
         Return p
     End Function
 
