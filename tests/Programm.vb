@@ -158,23 +158,30 @@ Public Class Programm
     ''' </summary>
     Public Function Drücke(ByVal Ziel As Control, ByVal Taste As Keys, Optional ByVal Warten As Boolean = False) As KeyEventArgs
         Dim Args As New KeyEventArgs(Taste)
-        Dim Handlung As Action = Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Ziel, New Object() {Args})
+        Dim Handlung As Action = Sub() Löse(Ziel, GetType(Control), "OnKeyDown", Args)
         If Warten Then Tue(Handlung) Else Ziel.BeginInvoke(Handlung)
         Return Args
     End Function
 
     ''' <summary>
+    ''' Raises an event of a control through its protected On method, as Windows Forms does.
+    ''' </summary>
+    Private Shared Sub Löse(ByVal Ziel As Control, ByVal Art As Type, ByVal Methode As String, ByVal Args As EventArgs)
+        Art.GetMethod(Methode, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Ziel, New Object() {Args})
+    End Sub
+
+    ''' <summary>
     ''' A character typed into a control, as its KeyPress handler gets it.
     ''' </summary>
     Public Sub Tippe(ByVal Ziel As Control, ByVal Zeichen As Char)
-        Ziel.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Ziel, New Object() {New KeyPressEventArgs(Zeichen)})))
+        Ziel.BeginInvoke(New Action(Sub() Löse(Ziel, GetType(Control), "OnKeyPress", New KeyPressEventArgs(Zeichen))))
     End Sub
 
     ''' <summary>
     ''' Chooses a context menu item as a click does: the menu raises ItemClicked.
     ''' </summary>
     Public Sub Wähle(ByVal Menü As ToolStrip, ByVal Eintrag As String)
-        Menü.BeginInvoke(New Action(Sub() GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Menü, New Object() {New ToolStripItemClickedEventArgs(Menü.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = Eintrag))})))
+        Menü.BeginInvoke(New Action(Sub() Löse(Menü, GetType(ToolStrip), "OnItemClicked", New ToolStripItemClickedEventArgs(Menü.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = Eintrag)))))
     End Sub
 
     ''' <summary>
