@@ -49,6 +49,6 @@ Public Class EinsteigerMld
         End Select
     End Sub
     Private Sub Txt_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Txt.LostFocus
-        If Me.Visible Then Me.Close()
+        If Me.Visible And Not ContainsFocus Then Me.Close()
     End Sub
 End Class

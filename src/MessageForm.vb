@@ -105,7 +105,7 @@ Public Class MessageForm
     End Sub
 
     Private Sub Rtf_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Rtf.LostFocus
-        If Me.Visible Then Me.Close()
+        If Me.Visible And Not ContainsFocus Then Me.Close()
     End Sub
 
 End Class

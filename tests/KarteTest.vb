@@ -54,7 +54,8 @@ Public Class KarteTest
                                Karte.BeginInvoke(New Action(Sub() Karte.MainText.SelectionStart = Köln))
                                Name = p.Warte(Of EinsteigerMld)()
                                Assert.Equal("Köln, Stadt", p.Lies(Function() Name.Txt.Text))
-                               ' Closes by itself after the display time, 3 seconds.
+                               ' Closes by itself after the display time, 3 seconds, not before.
+                               Assert.False(p.Zu(Name, 1))
                                Assert.True(p.Zu(Name, 6))
                            End Sub)
     End Sub

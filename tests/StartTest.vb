@@ -5,6 +5,8 @@ Public Class StartTest
                                Dim p As Programm = Programm.Starte()
                                Dim Willkommen As MessageForm = p.Warte(Of MessageForm)()
                                Assert.Contains("Willkommen bei", p.Lies(Function() Willkommen.Rtf.Text))
+                               ' It waits for the user, also when the window manager moves the focus.
+                               Assert.False(p.Zu(Willkommen, 1))
                                Dim Karte As DLKarte = p.Karte()
                                Assert.StartsWith("Normalansicht - Karte 1 - Zeile 1 Spalte 1", p.Lies(Function() Karte.TxtStatus.Text))
                                p.Drücke(Karte.MainText, Keys.Escape)

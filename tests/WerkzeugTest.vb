@@ -92,6 +92,7 @@ Public Class WerkzeugTest
                                                             "Name: Ludwigshafen am Rhein, Stadt", "Einwohner: 172.253", "Gewählter Anzeigemodus: 6", "6 Über 25.000 Einwohner - >25.000"}
                                    Assert.Contains(Zeile, Text)
                                Next
+                               Assert.False(p.Zu(Info, 1))
                                p.Drücke(Info.Rtf, Keys.Escape)
                                Assert.True(p.Zu(Info))
                            End Sub)
@@ -106,6 +107,7 @@ Public Class WerkzeugTest
                                Dim Anleitung As MessageForm = p.Warte(Of MessageForm)()
                                Dim Text As String = p.Lies(Function() Anleitung.Rtf.Text)
                                Assert.StartsWith("## Anleitung zu EasyCity", Text)
+                               Assert.False(p.Zu(Anleitung, 1))
                                Dim Abschnitte As New List(Of Integer)
                                Do
                                    p.Drücke(Anleitung.Rtf, Keys.F4, True)
