@@ -391,6 +391,9 @@ Public Class DLKarte
             ZurückInsZentrum()
             Exit Sub
         End If
+        ' The display modes load a whole prebuilt map, so the lupe is left first and the lookup
+        ' arrays describe that map.
+        If LupeIstAktiv Then ZeigeErstenQuadranten()
         If cs = BisTausend Then
             Modus = 1
             FülleMatrix()
@@ -1101,13 +1104,13 @@ weiter:
                 CityList.Visible = True
                 CityList.Focus()
             Case Keys.Left
-                If (P = 64 And Quadrant > 3) Or (Lupe40IstAktiv = True And P = 13) Or P = 1 Then
+                If (P = 64 And Quadrant > 3) Or (Lupe40IstAktiv = True And P = 1) Or P = 1 Then
                     e.SuppressKeyPress = True
                     PlaySound("Fehlerton.wav")
                 End If
             Case Keys.Right
                 If LupeIstAktiv = True Then
-                    If P = 63 Or (P = 52 And Lupe40IstAktiv = True) Then
+                    If P = 63 Or (P = 40 And Lupe40IstAktiv = True) Then
                         e.SuppressKeyPress = True
                         PlaySound("Fehlerton.wav")
                     End If

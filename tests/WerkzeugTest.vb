@@ -20,9 +20,20 @@ Public Class WerkzeugTest
                                    p.Drücke(Karte.MainText, Keys.Z, True)
                                    Assert.Equal(Lupe(1), p.Lies(Function() Karte.MainText.SelectionStart))
                                Next
+                               ' The 40-cell lupe's edges: the line in the middle starts at 801, and its end is column 40.
+                               p.Tue(Sub() Karte.MainText.SelectionStart = 801 + 12)
+                               Assert.False(p.Drücke(Karte.MainText, Keys.Left, True).SuppressKeyPress)
+                               p.Tue(Sub() Karte.MainText.SelectionStart = 801 + 39)
+                               Assert.True(p.Drücke(Karte.MainText, Keys.Right, True).SuppressKeyPress)
                                p.Drücke(Karte.MainText, Keys.Escape, True)
                                Assert.StartsWith("Normalansicht - Karte 1", p.Lies(Function() Karte.TxtStatus.Text))
                                Assert.DoesNotContain("Ÿ", p.Lies(Function() Karte.MainText.Text))
+                               ' A display mode chosen in the lupe shows the whole map and finds its towns.
+                               p.Tue(Sub() Karte.MainText.SelectionStart = Flensburg)
+                               p.Drücke(Karte.MainText, Keys.L, True)
+                               p.Wähle(Karte.ContextMenu, "7 Komplette Übersicht")
+                               p.Tue(Sub() Karte.MainText.SelectionStart = Flensburg)
+                               Assert.StartsWith("Normalansicht - Karte 1 - Zeile 6 Spalte 50" & vbCrLf & "Ab Köln, Domstadt ..459,21 km", p.Lies(Function() Karte.TxtStatus.Text))
                            End Sub)
     End Sub
 
