@@ -168,11 +168,21 @@ Public Class DLKarte
                 If Ort(i).ToString = StandOrt Then
                     StandOrtB = b(i)
                     StandOrtL = l(i)
-                    ' The home cell is the current caret row and column; it is not computed from
-                    ' the town. The coordinates come from the first town with that name. If no
-                    ' town matches, nothing is saved.
-                    StandortP = P
-                    StandortZ = Z
+                    ' The home cell is the one the town's coordinates give in the normal map,
+                    ' counted as FülleMatrix does, wherever the caret is. The coordinates come
+                    ' from the first town with that name. If no town matches, nothing is saved.
+                    StandortP = 0
+                    For x As Single = 5.9 To 15 Step StandardLlänge
+                        If x >= StandOrtL Then Exit For
+                        StandortP = StandortP + 1
+                    Next
+                    StandortZ = 0
+                    For y As Single = 47.4 To 55.1 Step StandardBreite
+                        If y > StandOrtB Then Exit For
+                        StandortZ = StandortZ + 1
+                    Next
+                    ' Mirrored as there; the status line counts rows from matrix row 6.
+                    StandortZ = Math.Abs(StandortZ - 174) + 1 - 5
                     SchreibeIniDatei()
                     BaustatusZeileAuf()
                     Exit Sub

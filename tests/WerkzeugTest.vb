@@ -75,6 +75,14 @@ Public Class WerkzeugTest
                                Assert.Equal("False\Flensburg, Stadt\9,43751\54,78252\False\3\6\50\0\0", String.Join("\", Programm.Ini()))
                                p.Tue(Sub() Karte.MainText.SelectionStart = Kiel)
                                Assert.EndsWith("Ab Flensburg, Stadt 68,34 km - 9 Schritte rechts, 10 Schritte runter", p.Lies(Function() Karte.TxtStatus.Text))
+                               ' From the lupe the home is the town's cell in the map, not the caret's in the lupe.
+                               p.Drücke(Karte.MainText, Keys.L, True)
+                               p.Drücke(Karte.MainText, Keys.F3)
+                               Frage = p.Warte(Of Form)("Abfrage")
+                               p.Beantworte(Frage, DialogResult.Yes)
+                               Assert.True(p.Zu(Frage))
+                               p.Drücke(Karte.MainText, Keys.Escape, True)
+                               Assert.Equal("Kiel, Landeshauptstadt\10,13489\54,32133\False\3\16\59", String.Join("\", Programm.Ini().Skip(1).Take(7)))
                                ' From the list, answered No: nothing changes. (Mono's list takes F3 as a search
                                ' for "r" first and selects the first town with R.)
                                p.Drücke(Karte.MainText, Keys.F, True)
@@ -83,7 +91,7 @@ Public Class WerkzeugTest
                                Frage = p.Warte(Of Form)("Abfrage")
                                Assert.Equal(p.Lies(Function() Karte.CityList.SelectedItems(0).Text) & " als Standort festlegen?", p.Beantworte(Frage, DialogResult.No))
                                Assert.True(p.Zu(Frage))
-                               Assert.Equal("Flensburg, Stadt", Programm.Ini(1))
+                               Assert.Equal("Kiel, Landeshauptstadt", Programm.Ini(1))
                            End Sub)
     End Sub
 
