@@ -806,7 +806,8 @@ weiter:
 
 
     Private Sub Infos()
-        Dim Inf As String = MainText.Text.Substring(MainText.SelectionStart, 1)
+        ' Past the last character the caret counts as on a space.
+        Dim Inf As String = (MainText.Text & " ").Substring(MainText.SelectionStart, 1)
         If Inf <> " " Then
             Prompt = Anzeige & "Gewählter Anzeigemodus: " & Modus.ToString & vbCrLf _
                 & "Je nach Größe werden die vier Symbole . - = % verwendet." & vbCrLf _

@@ -100,6 +100,7 @@ Public Class WerkzeugTest
         Programm.Prüfe(Me, Sub()
                                Dim p As Programm = Programm.Starte(NamenTest.OhneNamen)
                                Dim Karte As DLKarte = p.Karte()
+                               p.Tue(Sub() Karte.MainText.SelectionStart = Karte.MainText.TextLength)
                                p.Drücke(Karte.MainText, Keys.Space, True)
                                Assert.Null(p.Warte(Of MessageForm)(Sekunden:=1))
                                p.Drücke(Karte.MainText, Keys.D2, True)
