@@ -1033,7 +1033,7 @@ weiter:
             Süd = Z - StandortZ
             SO = Süd.ToString & " Schritte runter"
             If Süd = 1 Then
-                SO = SO.Replace("te", "t")
+                SO = SO.Replace("Schritte", "Schritt")
             End If
         End If
         If StandortP < P Then

@@ -141,7 +141,7 @@ Public Class Form1
         With My.Computer.FileSystem
             If Not .FileExists("dk.dat") Then machnet = True
             If Not .FileExists("easycity.txt") Then machnet = True
-            Dim anzsound As Integer = .GetFiles(PPSounds).Count
+            Dim anzsound As Integer = If(.DirectoryExists(PPSounds), .GetFiles(PPSounds).Count, 0)
             ' The counts must match exactly; one missing or extra file in either folder blocks the
             ' start.
             If anzsound <> 11095 Then
@@ -150,7 +150,7 @@ Public Class Form1
                 ' one is shown.
                 was = "Es müssen 11095 Sounds vorhanden sein. Es sind " & anzsound.ToString
             End If
-            Dim anzkarten As Integer = .GetFiles(AppPath & "karten\").Count
+            Dim anzkarten As Integer = If(.DirectoryExists(AppPath & "karten\"), .GetFiles(AppPath & "karten\").Count, 0)
             If anzkarten <> 84 Then
                 machnet = True
                 was = "Es müssen 84 Karten vorhanden sein. Es sind " & anzkarten.ToString

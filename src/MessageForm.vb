@@ -84,7 +84,7 @@ Public Class MessageForm
                             PlaySound("kontrollton.wav")
 
                             ' An extra sound marks a return to the first marker.
-                            If index = Rtf.Text.IndexOf(stichwort) Then
+                            If zähler + index = Rtf.Text.IndexOf(stichwort) Then
                                 PlaySound("erstesdatenfeld.wav")
                             End If
                             Exit Do

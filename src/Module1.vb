@@ -53,6 +53,8 @@ Module Module1
             Case 6, 7, 8
                 Tau = Tau.Insert(Tau.Length - 6, ".")
                 Prompt = Tau.Insert(Tau.Length - 3, ".") & nachkomma
+            Case Else
+                Prompt = Tau & nachkomma
         End Select
         Prompt = vz & Prompt
     End Sub
