@@ -806,9 +806,9 @@ weiter:
 
 
     Private Sub Infos()
-        ' Past the last character the caret counts as on a space.
+        ' Past the last character the caret counts as on a space. The lupe's frame holds no town.
         Dim Inf As String = (MainText.Text & " ").Substring(MainText.SelectionStart, 1)
-        If Inf <> " " Then
+        If Inf <> " " And Inf <> "Ÿ" Then
             Prompt = Anzeige & "Gewählter Anzeigemodus: " & Modus.ToString & vbCrLf _
                 & "Je nach Größe werden die vier Symbole . - = % verwendet." & vbCrLf _
                 & "Hast Du die Farbansicht gewählt, so gibt es folgende Farben:" & vbCrLf _
@@ -953,7 +953,8 @@ weiter:
         Dim Sch As String = ""
         If MainText.Text.Length > MainText.SelectionStart Then
             Sch = MainText.Text.Substring(MainText.SelectionStart, 1)
-            If Sch <> " " And Sch <> "Ÿ" Then
+            ' A line feed, at the end of a line, holds no town either.
+            If Sch <> " " And Sch <> "Ÿ" And Sch <> vbLf Then
                 AbSpalte = 0
                 Abzeile = 1
                 ' Centers the window on S0, the town from the last status update for the caret's

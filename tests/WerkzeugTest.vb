@@ -7,6 +7,8 @@ Public Class WerkzeugTest
         Programm.Prüfe(Me, Sub()
                                Dim p As Programm = Programm.Starte(NamenTest.OhneNamen)
                                Dim Karte As DLKarte = p.Karte()
+                               ' At a line's end, on its line feed, no town is magnified.
+                               p.Tue(Sub() Karte.MainText.SelectionStart = 64)
                                p.Drücke(Karte.MainText, Keys.L, True)
                                Assert.StartsWith("Normalansicht", p.Lies(Function() Karte.TxtStatus.Text))
                                p.Tue(Sub() Karte.MainText.SelectionStart = Flensburg)
@@ -20,6 +22,10 @@ Public Class WerkzeugTest
                                    p.Drücke(Karte.MainText, Keys.Z, True)
                                    Assert.Equal(Lupe(1), p.Lies(Function() Karte.MainText.SelectionStart))
                                Next
+                               ' The frame holds no town to inform about.
+                               p.Tue(Sub() Karte.MainText.SelectionStart = 0)
+                               p.Drücke(Karte.MainText, Keys.Space)
+                               Assert.Null(p.Warte(Of MessageForm)(Sekunden:=1))
                                ' The 40-cell lupe's edges: the line in the middle starts at 801, and its end is column 40.
                                p.Tue(Sub() Karte.MainText.SelectionStart = 801 + 12)
                                Assert.False(p.Drücke(Karte.MainText, Keys.Left, True).SuppressKeyPress)
