@@ -953,8 +953,9 @@ weiter:
         Dim Sch As String = ""
         If MainText.Text.Length > MainText.SelectionStart Then
             Sch = MainText.Text.Substring(MainText.SelectionStart, 1)
-            ' A line feed, at the end of a line, holds no town either.
-            If Sch <> " " And Sch <> "Ÿ" And Sch <> vbLf Then
+            ' S0 is -1 where the cell holds no town, as on a line's end, where the character is a line
+            ' feed.
+            If Sch <> " " And Sch <> "Ÿ" And S0 <> -1 Then
                 AbSpalte = 0
                 Abzeile = 1
                 ' Centers the window on S0, the town from the last status update for the caret's
@@ -1116,7 +1117,8 @@ weiter:
                 CityList.Visible = True
                 CityList.Focus()
             Case Keys.Left
-                If (P = 64 And Quadrant > 3) Or (Lupe40IstAktiv = True And P = 1) Or P = 1 Then
+                ' Column 1 is the left edge of every view, the 40-cell lupe's included.
+                If (P = 64 And Quadrant > 3) Or P = 1 Then
                     e.SuppressKeyPress = True
                     PlaySound("Fehlerton.wav")
                 End If
