@@ -147,10 +147,9 @@ Public Class DLKarte
 
 
     Private Sub AktivierungLöschen()
-        Dim Antwort As Integer = 6
-        Antwort = MsgBox("Möchtest Du die Aktivierung löschen?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2)
-        ' 6 is the Yes button; DefaultButton2 makes No the default.
-        If Antwort = 6 Then
+        Dim Antwort As MsgBoxResult = MsgBox("Möchtest Du die Aktivierung löschen?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2)
+        ' DefaultButton2 makes No the default.
+        If Antwort = MsgBoxResult.Yes Then
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\MyAppCity", "", "0000")
             MsgBox("gelöscht!")
             Me.Close()
@@ -160,9 +159,8 @@ Public Class DLKarte
 
 
     Private Sub AlsStandort()
-        Dim Antwort As Integer = 6
-        Antwort = MsgBox(SuchWort & " als Standort festlegen?", MsgBoxStyle.YesNo, "Abfrage")
-        If Antwort = 6 Then
+        Dim Antwort As MsgBoxResult = MsgBox(SuchWort & " als Standort festlegen?", MsgBoxStyle.YesNo, "Abfrage")
+        If Antwort = MsgBoxResult.Yes Then
             StandOrt = SuchWort
             For i As Integer = 0 To Ortsmax
                 If Ort(i).ToString = StandOrt Then

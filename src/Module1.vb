@@ -59,15 +59,14 @@ Module Module1
         Prompt = vz & Prompt
     End Sub
     Sub PlaySound(ByVal Gibwieder As String)
-        Dim Schleife As Integer = 1
+        Dim Abspielmodus As AudioPlayMode = AudioPlayMode.Background
         Gibwieder = PPSounds & Gibwieder
-        ' The first-field sound plays with mode 0 (WaitToComplete), blocking until it ends; all
-        ' others use mode 1 (Background).
+        ' The first-field sound blocks until it ends; all others play in the background.
         If Gibwieder.Contains(ErstesElementTon) Then
-            Schleife = 0
+            Abspielmodus = AudioPlayMode.WaitToComplete
         End If
         Try
-            My.Computer.Audio.Play(Gibwieder, CType(Schleife, AudioPlayMode))
+            My.Computer.Audio.Play(Gibwieder, Abspielmodus)
         Catch ex As Exception
             My.Computer.Audio.Stop()
         End Try
