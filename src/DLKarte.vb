@@ -163,7 +163,7 @@ Public Class DLKarte
         If Antwort = MsgBoxResult.Yes Then
             StandOrt = SuchWort
             For i As Integer = 0 To Ortsmax
-                If Ort(i).ToString = StandOrt Then
+                If Ort(i) = StandOrt Then
                     StandOrtB = b(i)
                     StandOrtL = l(i)
                     ' The home cell is the one the town's coordinates give in the normal map,
@@ -255,8 +255,8 @@ Public Class DLKarte
                             S0 = S
                         End If
                         Orte = Orte & Ort(S) & " und "
-                        SetzeTausenderPunkt(Einw(S).ToString)
-                        Anzeige = Anzeige & "Name: " & Ort(S).ToString & vbCrLf _
+                        SetzeTausenderPunkt(Einw(S))
+                        Anzeige = Anzeige & "Name: " & Ort(S) & vbCrLf _
                         & "Längengrad: " & l(S).ToString & vbCrLf _
                         & "Breitengrad: " & b(S).ToString & vbCrLf _
                         & "Einwohner: " & Prompt & vbCrLf _
@@ -275,7 +275,6 @@ Public Class DLKarte
                     Else
                         Dim Ort0 As Integer
                         Ort0 = S0
-                        Dim Snd As String = ""
 
                         ' Sound file numbers follow the town index, so the line order of dk.dat
                         ' must match the audio files. Index 0 plays o0000003.mp3, index 4810 plays
@@ -283,20 +282,17 @@ Public Class DLKarte
                         ' and 6 digits.
                         If Ort0 < 4810 Then
                             Ort0 = Ort0 + 3
-                            Snd = PPSounds & "o" & ("0000000" & Ort0.ToString).Substring(Ort0.ToString.Length) & ".mp3"
-                            TxtName = Snd.ToString
+                            TxtName = PPSounds & "o" & ("0000000" & Ort0.ToString).Substring(Ort0.ToString.Length) & ".mp3"
                             Form1.mp3Stop(TxtName)
                             Form1.mp3Play(TxtName)
                         ElseIf Ort0 < 9650 Then
                             Ort0 = Ort0 - 4807
-                            Snd = PPSounds & "dko" & ("00000" & Ort0.ToString).Substring(Ort0.ToString.Length) & ".mp3"
-                            TxtName = Snd.ToString
+                            TxtName = PPSounds & "dko" & ("00000" & Ort0.ToString).Substring(Ort0.ToString.Length) & ".mp3"
                             Form1.mp3Stop(TxtName)
                             Form1.mp3Play(TxtName)
                         ElseIf Ort0 < 11100 Then
                             Ort0 = Ort0 - 9647
-                            Snd = PPSounds & "o3" & ("000000" & Ort0.ToString).Substring(Ort0.ToString.Length) & ".mp3"
-                            TxtName = Snd.ToString
+                            TxtName = PPSounds & "o3" & ("000000" & Ort0.ToString).Substring(Ort0.ToString.Length) & ".mp3"
                             Form1.mp3Stop(TxtName)
                             Form1.mp3Play(TxtName)
                         End If
@@ -476,8 +472,7 @@ Public Class DLKarte
                 If Not .FileExists(IniDatei) Then
                     .WriteAllText(IniDatei, "True\Köln, Domstadt mit Ford\6,957068\50,93811\True\3\91\15\0\0", False)
                 End If
-                Dim ZwischenInput As String = .ReadAllText(IniDatei)
-                Ini = (ZwischenInput).Split("\")
+                Ini = .ReadAllText(IniDatei).Split("\")
             End With
             If Ini.Length = 10 Then Exit Do
             My.Computer.FileSystem.DeleteFile(IniDatei)
@@ -524,12 +519,12 @@ Public Class DLKarte
                     Exit Do
                 Else
                     Anzahl = Anzahl + 1
-                    Orte = Zeile.ToString.Split("\")
-                    Ort(Anzahl) = CStr(Orte(0))
+                    Orte = Zeile.Split("\")
+                    Ort(Anzahl) = Orte(0)
                     ' The list is sorted, so its indices differ from town indices. Lookups go back
                     ' through the name and take the first town that has it.
-                    CityList.Items.Add(Ort(Anzahl).ToString)
-                    Einw(Anzahl) = CStr(Orte(3))
+                    CityList.Items.Add(Ort(Anzahl))
+                    Einw(Anzahl) = Orte(3)
                     l(Anzahl) = CSng(Orte(1))
                     b(Anzahl) = CSng(Orte(2))
                 End If
@@ -775,13 +770,13 @@ Public Class DLKarte
                 End If
                 ' In every mode, towns above 50,000 show their initial instead of a size symbol.
                 If CDbl(Einw(Nr)) > 50000 Then
-                    Symbol = Ort(Nr).ToString.Substring(0, 1)
+                    Symbol = Ort(Nr).Substring(0, 1)
                 End If
                 Try
                     If Symbol <> " " And Symbol <> "" Then
                         ' A column outside the 127 spaces of a row, or column 0, makes Substring
                         ' throw. The handler then shows the town and ends the program.
-                        z1 = Linie(Stelle).ToString.Substring(Spalte - 1, 1)
+                        z1 = Linie(Stelle).Substring(Spalte - 1, 1)
                         If z1 <> " " Then
                             Doppel = Doppel + 1
                         End If
@@ -789,12 +784,12 @@ Public Class DLKarte
                         ' - =" are replaced by any later town in the same cell. Doppel counts
                         ' every cell that was already taken.
                         If Not ABisZ.Contains(z1) Then
-                            Linie(Stelle) = Linie(Stelle).ToString.Substring(0, Spalte - 1) & Symbol & Linie(Stelle).ToString.Substring(Spalte)
+                            Linie(Stelle) = Linie(Stelle).Substring(0, Spalte - 1) & Symbol & Linie(Stelle).Substring(Spalte)
                         End If
                     End If
 
                 Catch ex As Exception
-                    MsgBox(Ort(Nr).ToString & "Zeilenlänge:" & Linie(Stelle).Length.ToString & "Zelle: " & Spalte.ToString)
+                    MsgBox(Ort(Nr) & "Zeilenlänge:" & Linie(Stelle).Length.ToString & "Zelle: " & Spalte.ToString)
                     End
                 End Try
             End If
@@ -856,7 +851,7 @@ weiter:
                 SuchWort = CityList.Items.Item(LsvIndex).Text
                 CityList.Visible = False
                 For a = 0 To Ortsmax
-                    If Ort(a).ToString = SuchWort Then
+                    If Ort(a) = SuchWort Then
                         ' The search always switches to the full mode so that every town has a
                         ' symbol in the loaded map.
                         Modus = 7
@@ -982,7 +977,7 @@ weiter:
                         ZeileNummer += 1
                     Loop Until ZeileNummer > 60
                     ZeilenText = ZeilenText & Linie(61)
-                    MainText.Text = ZeilenText.ToString
+                    MainText.Text = ZeilenText
                     ' Coloring runs while MainText is still hidden by FülleMatrix, so its many
                     ' selection changes do not reach BaustatusZeileAuf. The view is made visible
                     ' only afterwards.
@@ -1002,7 +997,7 @@ weiter:
 
                     ZeilenText = ZeilenText & Rahmen40
 
-                    MainText.Text = ZeilenText.ToString
+                    MainText.Text = ZeilenText
                     Einfärben()
                     MainText.Visible = True
                     MainText.SelectionStart = Zentrum40
@@ -1097,7 +1092,7 @@ weiter:
                 MessageForm.ShowDialog()
             Case Keys.F3
                 If S0 <> -1 Then
-                    SuchWort = Ort(S0).ToString
+                    SuchWort = Ort(S0)
                     AlsStandort()
                 Else
                     PlaySound("Fehlerton.wav")

@@ -38,10 +38,10 @@ Module Module1
         ' unchanged.
         Tau = Tau.Replace(".", "")
         Dim nachkomma As String = ""
-        Dim komma As Integer = Tau.ToString.IndexOf(",")
+        Dim komma As Integer = Tau.IndexOf(",")
         If komma <> -1 Then
             nachkomma = Tau.Substring(komma)
-            Tau = Tau.ToString.Remove(komma)
+            Tau = Tau.Remove(komma)
         End If
         ' Example: "-1234567,89" gives "-1.234.567,89". Only up to nine integer digits are
         ' grouped.
