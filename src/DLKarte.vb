@@ -986,7 +986,7 @@ weiter:
                     MainText.SelectionStart = Zentrum
                 Else
                     WertWegenLupe = 5
-                    ZeilenText = "ŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸŸ" & vbLf
+                    ZeilenText = Rahmen40 & vbLf
                     Dim ZeileNummer As Integer
                     ' The 40-cell lupe shows only the central rows 13 to 49 and cells 14 to 50.
                     ZeileNummer = 13

@@ -12,7 +12,7 @@ Public Class MessageForm
         Rtf.Text = ""
         PlaySound("kontrollton.wav")
         ' Prompt is changed in place, so the hint becomes part of the shared text.
-        Prompt &= vbCrLf & vbCrLf & "   weiter mit der Leertaste, Eingabetaste oder Escape"
+        Prompt &= WeiterMitLeer
 
         Rtf.Text = Prompt
         ' The screen-reader name starts at OffsetMld, the same place as the caret.
