@@ -41,8 +41,8 @@ Public Class DLKarte
 
 
     Const MAnzeigeAutomatik As String = "Anzeige der Städtenamen ein- und ausschalten"
-    Const MAnzeigeDauerC As String = "Dauer der Anzeige von Städtenamen festlegen..."
-    Const MBuntc As String = "Bunte Darstellung ein- und ausschalten"
+    Const MAnzeigeDauer As String = "Dauer der Anzeige von Städtenamen festlegen..."
+    Const MBunt As String = "Bunte Darstellung ein- und ausschalten"
     Const MFinde As String = "Finde eine Stadt"
     Const MInfos As String = "Informationen zum aktuellen Ort   Leertaste"
     Const MLupe As String = "Lupenansicht"
@@ -119,7 +119,7 @@ Public Class DLKarte
     Dim S As Integer = 0
     Dim S0 As Integer = -1
     Private StandardBreite As Single = 0.0F
-    Private StandardLlänge As Single = 0.0F
+    Private StandardLänge As Single = 0.0F
     Dim StandOrt As String = ""
     Dim StandOrtB As Single = 0.0F
     Private StandortZ As Integer = 0
@@ -170,7 +170,7 @@ Public Class DLKarte
                     ' counted as FülleMatrix does, wherever the caret is. The coordinates come
                     ' from the first town with that name. If no town matches, nothing is saved.
                     StandortP = 0
-                    For x As Single = 5.9 To 15 Step StandardLlänge
+                    For x As Single = 5.9 To 15 Step StandardLänge
                         If x >= StandOrtL Then Exit For
                         StandortP = StandortP + 1
                     Next
@@ -191,23 +191,23 @@ Public Class DLKarte
 
 
     Private Sub AnzeigeDauer()
-        Dim zz As String
-        Dim z0 As Double
+        Dim Antwort As String
+        Dim Sekunden As Double
         Do
-            zz = InputBox("Anzeigedauer der Städtenamen in Sekunden festlegen", "Abfrage", AnzeigeDauerI.ToString)
-            If zz = "" Then Exit Sub
+            Antwort = InputBox("Anzeigedauer der Städtenamen in Sekunden festlegen", "Abfrage", AnzeigeDauerI.ToString)
+            If Antwort = "" Then Exit Sub
             ' Val reads a leading number and the fraction is dropped, so "7.9" gives 7. Text
             ' without a number gives 0 and is rejected. Cancel or an empty answer keeps the old
             ' value.
-            z0 = Val(zz) : z0 = Fix(z0)
-            If z0 > 20 Or z0 < 1 Then
+            Sekunden = Val(Antwort) : Sekunden = Fix(Sekunden)
+            If Sekunden > 20 Or Sekunden < 1 Then
                 MsgBox("Es sind nur Werte zwischen 1 und 20 möglich!", MsgBoxStyle.Critical)
                 Continue Do
             Else
                 Exit Do
             End If
         Loop
-        AnzeigeDauerI = z0
+        AnzeigeDauerI = Sekunden
         SchreibeIniDatei()
     End Sub
 
@@ -304,12 +304,12 @@ Public Class DLKarte
                 End If
             End If
         End If
-        Dim Modus1 As String = "Normalansicht"
+        Dim Ansicht As String = "Normalansicht"
         If LupeIstAktiv Then
-            Modus1 = MLupe
+            Ansicht = MLupe
         End If
         If Lupe40IstAktiv Then
-            Modus1 = Modus1 & "40"
+            Ansicht = Ansicht & "40"
         End If
         ' Shifts back so the status line and the direction use the 40-cell view's own row and
         ' column.
@@ -342,7 +342,7 @@ Public Class DLKarte
         Ent = Ent.Replace("0,00", "0")
         ' Zero distance, which is also set when no town is under the caret, is shown as " ? km".
         If Ent = "0 km" Then Ent = " ? km"
-        TxtStatus.Text = Modus1 & " - Karte " & Quadrant.ToString & " - Zeile " & Z.ToString & " Spalte " & P.ToString & vbCrLf & _
+        TxtStatus.Text = Ansicht & " - Karte " & Quadrant.ToString & " - Zeile " & Z.ToString & " Spalte " & P.ToString & vbCrLf & _
             "Ab " & stO & Ent & Richtung
     End Sub
 
@@ -358,11 +358,11 @@ Public Class DLKarte
             AnzeigeJaNein()
             Exit Sub
         End If
-        If cs = MAnzeigeDauerC Then
+        If cs = MAnzeigeDauer Then
             AnzeigeDauer()
             Exit Sub
         End If
-        If cs = MBuntc Then
+        If cs = MBunt Then
             FarbeJaNein()
             Exit Sub
         End If
@@ -540,8 +540,8 @@ Public Class DLKarte
             ContextMenu.Items.Add(ÜberfünfundzwanzigTausend)
             ContextMenu.Items.Add(Alles)
             ContextMenu.Items.Add(MAnzeigeAutomatik)
-            ContextMenu.Items.Add(MAnzeigeDauerC)
-            ContextMenu.Items.Add(MBuntc)
+            ContextMenu.Items.Add(MAnzeigeDauer)
+            ContextMenu.Items.Add(MBunt)
             ContextMenu.Items.Add(MFinde)
             ContextMenu.Items.Add(MInfos)
             ContextMenu.Items.Add(MLupe)
@@ -557,7 +557,7 @@ Public Class DLKarte
         LupenLänge = Länge / 629
         LupenSpagatL = LupenLänge * 30
         StandardBreite = Breite / 165
-        StandardLlänge = Länge / 125
+        StandardLänge = Länge / 125
         Modus = 6
         Quadrant = 1
         FülleMatrix()
@@ -575,16 +575,16 @@ Public Class DLKarte
     Private Sub Einfärben()
         If farbig = True Then
             For i = 0 To MainText.Text.Length - 1
-                Dim z As String = MainText.Text.Substring(i, 1)
-                If ABisZ.Contains(z) Then
+                Dim Zeichen As String = MainText.Text.Substring(i, 1)
+                If ABisZ.Contains(Zeichen) Then
                     MainText.SelectionStart = i
                     MainText.SelectionLength = 1
                     MainText.SelectionColor = Color.Magenta
-                ElseIf z = "=" Then
+                ElseIf Zeichen = "=" Then
                     MainText.SelectionStart = i
                     MainText.SelectionLength = 1
                     MainText.SelectionColor = Color.Blue
-                ElseIf z = "-" Then
+                ElseIf Zeichen = "-" Then
                     MainText.SelectionStart = i
                     MainText.SelectionLength = 1
                     MainText.SelectionColor = Color.DarkGreen
@@ -638,7 +638,7 @@ Public Class DLKarte
         LöschDieLinien()
         If LupeIstAktiv = False Then
             Breite = StandardBreite
-            Länge = StandardLlänge
+            Länge = StandardLänge
         Else
             Breite = LupenBreite
             Länge = LupenLänge
@@ -901,9 +901,9 @@ weiter:
 
 
     Private Sub CityList_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CityList.SelectedIndexChanged
-        Dim l As ListView = CType(sender, ListView)
-        If l.SelectedIndices.Count > 0 Then
-            LsvIndex = l.SelectedIndices(0)
+        Dim Liste As ListView = CType(sender, ListView)
+        If Liste.SelectedIndices.Count > 0 Then
+            LsvIndex = Liste.SelectedIndices(0)
         End If
     End Sub
 
@@ -1009,10 +1009,10 @@ weiter:
 
 
     Private Sub RichtungErmitteln()
-        Dim i As Integer
+        Dim West As Integer
         Dim WE As String = ""
         Dim SO As String = ""
-        i = 0
+        West = 0
         Dim Ost As Integer = 0
         Dim Süd As Integer = 0
         ' Counts row and column steps from the saved home cell to the caret. SO and WE are equal
@@ -1039,9 +1039,9 @@ weiter:
             End If
         End If
         If StandortP > P Then
-            i = StandortP - P
-            WE = i.ToString & " Schritte links"
-            If i = 1 Then
+            West = StandortP - P
+            WE = West.ToString & " Schritte links"
+            If West = 1 Then
                 WE = WE.Replace("e", "")
             End If
         End If
@@ -1255,9 +1255,9 @@ weiter:
         ' The visible map is a prebuilt RTF chosen by color, section and mode, e.g. "karten\False
         ' 1 6.rtf". FülleMatrix only fills the lookup arrays and the lupe rows, so the file and
         ' the matrix must agree.
-        Dim Font As String = AppPath & "karten\" & farbig.ToString & " " & Quadrant.ToString & " " & Modus.ToString & ".rtf"
+        Dim Datei As String = AppPath & "karten\" & farbig.ToString & " " & Quadrant.ToString & " " & Modus.ToString & ".rtf"
         MainText.Visible = True
-        MainText.LoadFile(Font)
+        MainText.LoadFile(Datei)
         MainText.Focus()
         ' Offset keeps the caret at the same character index across mode and section changes.
         MainText.SelectionStart = Offset
