@@ -1009,10 +1009,9 @@ weiter:
 
 
     Private Sub RichtungErmitteln()
-        Dim West As Integer
         Dim WE As String = ""
         Dim SO As String = ""
-        West = 0
+        Dim West As Integer = 0
         Dim Ost As Integer = 0
         Dim Süd As Integer = 0
         ' Counts row and column steps from the saved home cell to the caret. SO and WE are equal
